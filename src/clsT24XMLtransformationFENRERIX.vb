@@ -2526,15 +2526,11 @@ Public Class clsT24XMLtransformationFENRERIX
         Return T24RespToIntegraResForReturnTransactionIdAsExtLoanNoAPIs(xmlDocT24Response, xmlComeFromIntegra, iInterface_Mode)
     End Function
 
+    ''' <summary>
+    ''' Mode 21 sends the same loan balance enquiry as mode 13, so its reply is converted the same way.
+    ''' </summary>
     Private Function T24RespToIntegraResRoutine(ByVal xmlDocT24Response As XmlDocument, ByVal xmlComeFromIntegra As XmlDocument, ByVal iInterface_Mode As Integer) As XmlDocument
-        Dim xmlDocFinalResToIntegra As New XmlDocument
-        Try
-        Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
-        End Try
-        Return xmlDocFinalResToIntegra
+        Return T24RespToIntegraResLoanEnquiry(xmlDocT24Response, xmlComeFromIntegra, iInterface_Mode)
     End Function
 
     ''' <summary>
@@ -2805,7 +2801,7 @@ Public Class clsT24XMLtransformationFENRERIX
                     AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "ValueDate", strValueDate)
                     AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "MaturityDate", strMaturityDate)
                     AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "ExposurePrtCurr", strExposurePrtCurr)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "MaturityDate", strExposureUsd)
+                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "ExposureUsd", strExposureUsd)
 
                 Next
             Else
@@ -3173,13 +3169,13 @@ Public Class clsT24XMLtransformationFENRERIX
         If xmlFaultMessageList.Count > 0 Then
             strErrorDesc = xmlFaultMessageList.Item(0).InnerText
         ElseIf xmlNodeFaultCode.Count > 0 Then
-            ' Each error is appended after ", " and then the first character is dropped: errors X
-            ' and Y build ", X, Y", which becomes " X, Y", still starting with a space.
+            ' Each error is appended after ", " and then the leading ", " is dropped: errors X and
+            ' Y build ", X, Y", which becomes "X, Y".
             For Each xmlNodeFaultMessage As XmlNode In xmlNodeFaultCode
                 strErrorDesc = strErrorDesc & ", " & xmlNodeFaultMessage.InnerText
             Next
             If strErrorDesc.Contains(",") Then
-                strErrorDesc = strErrorDesc.Substring(1)
+                strErrorDesc = strErrorDesc.Substring(2)
             End If
 
         Else
