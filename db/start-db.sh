@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
 # Starts a PostgreSQL server for the back end on 127.0.0.1:54329 (data in /tmp/veldetra-pg)
-# and creates the database veldetra from db/schema.sql the first time. Run as root or as a
-# user that may run postgres; installs the server from Debian's packages when it is absent.
+# and creates the database veldetra from db/schema.sql the first time, or anew with --fresh.
+# Run as root or as a user that may run postgres; installs the server from Debian's packages
+# when it is absent.
 set -euo pipefail
 cd "$(dirname "$0")"
 PGDATA=/tmp/veldetra-pg
@@ -21,6 +22,9 @@ if ! "${RUN[@]}" "$PGBIN/pg_ctl" -D "$PGDATA" status >/dev/null 2>&1; then
         -o "-c listen_addresses=127.0.0.1 -p 54329 -k /tmp" start >/dev/null
 fi
 PSQL=(psql -h 127.0.0.1 -p 54329 -U postgres -v ON_ERROR_STOP=1 -q)
+if [ "${1:-}" = --fresh ]; then
+    "${PSQL[@]}" -d postgres -c "DROP DATABASE IF EXISTS veldetra"
+fi
 if ! "${PSQL[@]}" -d postgres -tAc "SELECT 1 FROM pg_database WHERE datname = 'veldetra'" | grep -q 1; then
     "${PSQL[@]}" -d postgres -c "CREATE DATABASE veldetra"
     "${PSQL[@]}" -d veldetra -f schema.sql
