@@ -17,7 +17,7 @@ if [ ! -f "$PGDATA/PG_VERSION" ]; then
     [ "$(id -u)" = 0 ] && chown postgres "$PGDATA"
     "${RUN[@]}" "$PGBIN/initdb" -D "$PGDATA" -A trust -U postgres >/dev/null
 fi
-if ! "${RUN[@]}" "$PGBIN/pg_ctl" -D "$PGDATA" status >/dev/null 2>&1; then
+if ! "$PGBIN/pg_isready" -h 127.0.0.1 -p 54329 -q; then
     "${RUN[@]}" "$PGBIN/pg_ctl" -D "$PGDATA" -l "$PGDATA/server.log" -w \
         -o "-c listen_addresses=127.0.0.1 -p 54329 -k /tmp" start >/dev/null
 fi
