@@ -42,7 +42,7 @@ Public Class clsStaticParameterT24FENRERIX
 
     Public Shared ReadOnly Property SecureKey() As String
         Get
-            SecureKey = GetConfigValue("T24ServiceURL")
+            SecureKey = GetConfigValue("SecureKey")
         End Get
     End Property
 

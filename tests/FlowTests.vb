@@ -128,4 +128,10 @@ Public Class FlowTests
         Assert.Equal(xmlDoc.InnerXml, Stored(iRequest_Id, 1))
     End Sub
 
+    ' Each link setting comes from its own key.
+    <Fact>
+    Public Sub SecureKeyIsReadFromItsOwnSetting()
+        Assert.Equal("VELDETRA-TEST-KEY", clsStaticParameterT24FENRERIX.SecureKey)
+    End Sub
+
 End Class
