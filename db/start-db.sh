@@ -18,8 +18,10 @@ if [ ! -f "$PGDATA/PG_VERSION" ]; then
     "${RUN[@]}" "$PGBIN/initdb" -D "$PGDATA" -A trust -U postgres >/dev/null
 fi
 if ! "$PGBIN/pg_isready" -h 127.0.0.1 -p 54329 -q; then
+    # Nothing answers, so lock files left by a server that was killed are stale.
+    rm -f "$PGDATA/postmaster.pid" "$PGDATA"/.s.PGSQL.54329*
     "${RUN[@]}" "$PGBIN/pg_ctl" -D "$PGDATA" -l "$PGDATA/server.log" -w \
-        -o "-c listen_addresses=127.0.0.1 -p 54329 -k /tmp" start >/dev/null
+        -o "-c listen_addresses=127.0.0.1 -p 54329 -k $PGDATA" start >/dev/null
 fi
 PSQL=(psql -h 127.0.0.1 -p 54329 -U postgres -v ON_ERROR_STOP=1 -q)
 if [ "${1:-}" = --fresh ]; then
