@@ -115,18 +115,15 @@ Public Class clsT24Connector
         Try
 
             Dim strChannelName As String = clsStaticParameterT24FENRERIX.ChannelNameT24
-            Dim ts3 As String
-            Dim ts4 As String
-            Dim myString4 As String
+            Dim strDeclarationUpper As String
+            Dim strDeclarationLower As String
             Dim Response As String
             ' If the ping fails, nothing is sent or saved and an empty document is returned.
             If objT24ServiceConnector.PingChannel(strChannelName) Then
 
                 Response = objT24ServiceConnector.SendAndReceive(strChannelName, xmlDocT24Request.InnerXml)
-                ts3 = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?>"
-                ts4 = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>"
-
-                myString4 = ""
+                strDeclarationUpper = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?>"
+                strDeclarationLower = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>"
 
                 ' The reply is saved before the declaration is stripped, so the database keeps it
                 ' exactly as received.
@@ -134,8 +131,8 @@ Public Class clsT24Connector
 
                 ' Only these two exact declaration forms are removed: double-quoted, with upper-
                 ' or lowercase utf-8. Any other spelling stays in the string.
-                Response = Response.Replace(ts3, myString4)
-                Response = Response.Replace(ts4, myString4)
+                Response = Response.Replace(strDeclarationUpper, "")
+                Response = Response.Replace(strDeclarationLower, "")
 
                 xmlDocT24Response.XmlResolver = Nothing
                 xmlDocT24Response.LoadXml(Response)
