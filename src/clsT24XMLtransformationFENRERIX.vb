@@ -458,7 +458,7 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim strCustomerNo As String
             Dim strAmount As String
             Dim strRefNo As String
-            Dim xmlNodeOFSStandardEnquiry As XmlElement
+            Dim xmlNodeOFSTransactionInput As XmlElement
 
             strRefNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/RefNo")
             ' The customer number is read but never written to the request; the read still throws
@@ -467,14 +467,14 @@ Public Class clsT24XMLtransformationFENRERIX
             strAccountNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/AccountNo")
             strAmount = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/Amount")
 
-            xmlNodeOFSStandardEnquiry = AddXMLNode(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionInput")
-            xmlNodeOFSStandardEnquiry.SetAttribute("version", "MWI.BLOCK.SNG")
-            xmlNodeOFSStandardEnquiry.SetAttribute("operation", "PROCESS")
-            xmlNodeOFSStandardEnquiry.SetAttribute("application", "AC.LOCKED.EVENTS")
+            xmlNodeOFSTransactionInput = AddXMLNode(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionInput")
+            xmlNodeOFSTransactionInput.SetAttribute("version", "MWI.BLOCK.SNG")
+            xmlNodeOFSTransactionInput.SetAttribute("operation", "PROCESS")
+            xmlNodeOFSTransactionInput.SetAttribute("application", "AC.LOCKED.EVENTS")
 
-            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSStandardEnquiry, "field", strAccountNo, "name", "ACCOUNT.NUMBER")
-            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSStandardEnquiry, "field", strAmount, "name", "LOCKED.AMOUNT")
-            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSStandardEnquiry, "field", strRefNo, "name", "MWI.ORDER.NO")
+            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strAccountNo, "name", "ACCOUNT.NUMBER")
+            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strAmount, "name", "LOCKED.AMOUNT")
+            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strRefNo, "name", "MWI.ORDER.NO")
 
             Return True
         Catch ex As Exception
@@ -492,23 +492,23 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim strAccountNo As String
             Dim strAmount As String
             Dim strTransactionId As String
-            Dim xmlNodeOFSStandardEnquiry As XmlElement
+            Dim xmlNodeOFSTransactionInput As XmlElement
 
 
             strTransactionId = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/TransactionId")
             strAccountNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/AccountNo")
             strAmount = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/Amount")
 
-            xmlNodeOFSStandardEnquiry = AddXMLNode(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionInput")
-            xmlNodeOFSStandardEnquiry.SetAttribute("version", "MWI.BLOCK.SNG")
-            xmlNodeOFSStandardEnquiry.SetAttribute("operation", "PROCESS")
-            xmlNodeOFSStandardEnquiry.SetAttribute("application", "AC.LOCKED.EVENTS")
+            xmlNodeOFSTransactionInput = AddXMLNode(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionInput")
+            xmlNodeOFSTransactionInput.SetAttribute("version", "MWI.BLOCK.SNG")
+            xmlNodeOFSTransactionInput.SetAttribute("operation", "PROCESS")
+            xmlNodeOFSTransactionInput.SetAttribute("application", "AC.LOCKED.EVENTS")
 
             ' transactionId is appended before the field elements, so it precedes them inside
             ' ofsTransactionInput.
-            AddXMLNode(xmlDocT24Request, xmlNodeOFSStandardEnquiry, "transactionId", strTransactionId)
-            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSStandardEnquiry, "field", strAccountNo, "name", "ACCOUNT.NUMBER")
-            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSStandardEnquiry, "field", strAmount, "name", "LOCKED.AMOUNT")
+            AddXMLNode(xmlDocT24Request, xmlNodeOFSTransactionInput, "transactionId", strTransactionId)
+            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strAccountNo, "name", "ACCOUNT.NUMBER")
+            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strAmount, "name", "LOCKED.AMOUNT")
 
             Return True
         Catch ex As Exception
@@ -524,18 +524,18 @@ Public Class clsT24XMLtransformationFENRERIX
     Private Function CreateRequestDataBlockAccountUnHoldXml(ByVal xmlDocT24Request As XmlDocument, ByVal xmlComeFromIntegra As XmlDocument, ByVal rootNodeserviceRequest As XmlElement, ByVal iInterface_Mode As Integer) As Boolean
         Try
             Dim strRefNo As String
-            Dim xmlNodeOFSStandardEnquiry As XmlElement
+            Dim xmlNodeReversal As XmlElement
             strRefNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/RefNo")
 
-            xmlNodeOFSStandardEnquiry = AddXMLNode(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionReverse")
-            xmlNodeOFSStandardEnquiry.SetAttribute("application", "AC.LOCKED.EVENTS")
-            xmlNodeOFSStandardEnquiry.SetAttribute("version", "MWI.BLOCK.REVE.SNG")
-            xmlNodeOFSStandardEnquiry.SetAttribute("operation", "PROCESS")
+            xmlNodeReversal = AddXMLNode(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionReverse")
+            xmlNodeReversal.SetAttribute("application", "AC.LOCKED.EVENTS")
+            xmlNodeReversal.SetAttribute("version", "MWI.BLOCK.REVE.SNG")
+            xmlNodeReversal.SetAttribute("operation", "PROCESS")
             ' This is the only builder that also sets a function attribute, here equal to the
             ' application name.
-            xmlNodeOFSStandardEnquiry.SetAttribute("function", "AC.LOCKED.EVENTS")
+            xmlNodeReversal.SetAttribute("function", "AC.LOCKED.EVENTS")
 
-            AddXMLNode(xmlDocT24Request, xmlNodeOFSStandardEnquiry, "transactionId", strRefNo)
+            AddXMLNode(xmlDocT24Request, xmlNodeReversal, "transactionId", strRefNo)
             Return True
         Catch ex As Exception
             Throw ex
@@ -785,7 +785,7 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim strReviewDate As String
             Dim strProposalDate As String
             Dim strApprvdAmt As String
-            Dim strRelaedAmt As String
+            Dim strReleasedAmt As String
             Dim strLoanNo As String
 
 
@@ -798,7 +798,7 @@ Public Class clsT24XMLtransformationFENRERIX
             strMaturityDate = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/MaturityDate")
             strProposalDate = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ProposalDate")
             strApprvdAmt = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ApprovedODAmount")
-            strRelaedAmt = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ReleasedODAmount")
+            strReleasedAmt = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ReleasedODAmount")
             strLoanNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/LoanNo")
 
             xmlNodeOFSTransactionInput = AddXMLNodeWithAttribute(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionInput", "version", "MWI.SNG")
@@ -814,7 +814,7 @@ Public Class clsT24XMLtransformationFENRERIX
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strMaturityDate, "name", "EXPIRY.DATE")
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strProposalDate, "name", "PROPOSAL.DATE")
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strApprvdAmt, "name", "ALLETO.APPRVD.AMT")
-            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strRelaedAmt, "name", "ALLETO.RELSD.AMT")
+            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strReleasedAmt, "name", "ALLETO.RELSD.AMT")
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strLoanNo, "name", "MWI.OD.REF")
 
             Return True
@@ -837,7 +837,7 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim strReviewDate As String
             Dim strProposalDate As String
             Dim strApprvdAmt As String
-            Dim strRelaedAmt As String
+            Dim strReleasedAmt As String
             Dim strLoanNo As String
 
 
@@ -850,7 +850,7 @@ Public Class clsT24XMLtransformationFENRERIX
             strMaturityDate = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/MaturityDate")
             strProposalDate = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ProposalDate")
             strApprvdAmt = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ApprovedODAmount")
-            strRelaedAmt = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ReleasedODAmount")
+            strReleasedAmt = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/ReleasedODAmount")
             strLoanNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/LoanNo")
 
             xmlNodeOFSTransactionInput = AddXMLNodeWithAttribute(xmlDocT24Request, rootNodeserviceRequest, "ofsTransactionInput", "version", "MWI.CHILD.SNG")
@@ -866,7 +866,7 @@ Public Class clsT24XMLtransformationFENRERIX
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strMaturityDate, "name", "EXPIRY.DATE")
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strProposalDate, "name", "PROPOSAL.DATE")
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strApprvdAmt, "name", "ALLETO.APPRVD.AMT")
-            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strRelaedAmt, "name", "ALLETO.RELSD.AMT")
+            AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strReleasedAmt, "name", "ALLETO.RELSD.AMT")
             AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeOFSTransactionInput, "field", strLoanNo, "name", "MWI.OD.REF")
 
             Return True
@@ -1033,16 +1033,15 @@ Public Class clsT24XMLtransformationFENRERIX
             ' yields exactly one element, so one FIELD.VALUE is always written.
             myArrayList = strAcctNo.Split(New String() {"@#@"}, StringSplitOptions.None)
 
-            Dim mvCnt As Integer = 1
+            Dim svCnt As Integer = 1
 
-            ' mvCnt here counts sub-values despite its name; it starts at 1 and is converted
-            ' implicitly to the attribute string.
+            ' svCnt counts sub-values from 1 and is converted implicitly to the attribute string.
             For Each key As String In myArrayList
                 xmlFieldTag = AddXMLNode(xmlDocT24Request, xmlnodeAcctionTag, "field", key.ToString)
-                xmlFieldTag.SetAttribute("sv", mvCnt)
+                xmlFieldTag.SetAttribute("sv", svCnt)
                 xmlFieldTag.SetAttribute("name", "FIELD.VALUE")
                 xmlFieldTag.SetAttribute("mv", "1")
-                mvCnt += 1
+                svCnt += 1
             Next
 
             Return True
@@ -1752,7 +1751,7 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim strErrorDesc As String
             Dim strResponseStatus As Char
             Dim strXMLRoot As String
-            Dim strArrayVisaNo() As String
+            Dim strArrayNameWords() As String
 
             Dim strCustomerNo As String
             Dim strBankCBSCustomerCode As String
@@ -1806,13 +1805,13 @@ Public Class clsT24XMLtransformationFENRERIX
                 strCustomerName = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "FULL NAME"))
                 ' The full name is split on single spaces only to count words; surname and given
                 ' names are then cut from the original string.
-                strArrayVisaNo = strCustomerName.Trim.Split(" ")
+                strArrayNameWords = strCustomerName.Trim.Split(" ")
                 strCustName = strCustomerName
                 strSurName = ""
                 ' Example: "AAA BBB CCC" gives SurName " CCC" from the last space onward and
                 ' CustName "AAA BBB" (both trimmed when written). A one-word name keeps everything
                 ' in CustName and leaves SurName empty.
-                If strArrayVisaNo.Count > 1 Then
+                If strArrayNameWords.Count > 1 Then
                     strSurName = strCustomerName.Substring(strCustomerName.LastIndexOf(" "))
                     ' Replace removes every occurrence of the surname text, not only the last one,
                     ' so a name in which the same space-prefixed word appears twice loses both.
@@ -1956,12 +1955,12 @@ Public Class clsT24XMLtransformationFENRERIX
                     strClientName = ""
                     strAcType = ""
 
-                    Dim ssda As String
+                    Dim strBankNameValue As String
                     ' AcType is the second hyphen-separated part of the BANK NAME column:
                     ' "ABC-SAVINGS" gives SAVINGS, "A-B-C" gives B, and a value without a hyphen
                     ' leaves AcType empty.
-                    ssda = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "BANK NAME")
-                    arrBranchCustId = ssda.Split("-")
+                    strBankNameValue = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "BANK NAME")
+                    arrBranchCustId = strBankNameValue.Split("-")
                     If (arrBranchCustId.Count > 1) Then
                         strAcType = arrBranchCustId(1)
                     End If
@@ -1991,7 +1990,7 @@ Public Class clsT24XMLtransformationFENRERIX
 
                     strCustomerID = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CUSTOMER.ID"))
                     ' The unsplit BANK NAME text is also returned as BankName in ExtendedData.
-                    strBankName = ssda
+                    strBankName = strBankNameValue
                     strBankBranch = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "BANK BRANCH"))
                     strJointCust1 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER1"))
                     strJointCust2 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER2"))
@@ -2047,32 +2046,32 @@ Public Class clsT24XMLtransformationFENRERIX
 
             Dim ratenodes As XmlNodeList
             Dim staffExchangeRate As String
-            Dim sellrat As String
-            Dim buyrat As String
+            Dim strFirstRate As String
+            Dim strSecondRate As String
             If response = "S" Then
                 ' The absolute path expects a Reply root with at least two DataBlock/EXRATE/Data
                 ' records; with fewer, Item(1) is Nothing, reading it throws, and the Catch
                 ' returns the transformation error.
                 ratenodes = xmlDocT24Response.SelectNodes("/Reply/DataBlock/EXRATE/Data")
                 staffExchangeRate = "0"
-                Dim transationType As String
+                Dim strTransactionType As String
                 Dim transationTypePath As String
                 transationTypePath = "/Data/TransactionType"
-                transationType = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, transationTypePath)
+                strTransactionType = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, transationTypePath)
                 ' For type B the rate is the first record's StaffSellRate divided by the second
                 ' record's StaffBuyRate; for type S it is the first StaffBuyRate divided by the
                 ' second StaffSellRate. Example: 120 and 100 give 1.2. The comparison uppercases
                 ' the type, so b and s also match.
-                If transationType.ToUpper = "B" Then
+                If strTransactionType.ToUpper = "B" Then
 
-                    sellrat = ratenodes.Item(0)("StaffSellRate").InnerText
-                    buyrat = ratenodes.Item(1)("StaffBuyRate").InnerText
-                    staffExchangeRate = Convert.ToDouble(Convert.ToDouble(sellrat.Trim) / Convert.ToDouble(buyrat.Trim))
-                ElseIf transationType.ToUpper = "S" Then
+                    strFirstRate = ratenodes.Item(0)("StaffSellRate").InnerText
+                    strSecondRate = ratenodes.Item(1)("StaffBuyRate").InnerText
+                    staffExchangeRate = Convert.ToDouble(Convert.ToDouble(strFirstRate.Trim) / Convert.ToDouble(strSecondRate.Trim))
+                ElseIf strTransactionType.ToUpper = "S" Then
 
-                    sellrat = ratenodes.Item(0)("StaffBuyRate").InnerText
-                    buyrat = ratenodes.Item(1)("StaffSellRate").InnerText
-                    staffExchangeRate = Convert.ToDouble(Convert.ToDouble(sellrat.Trim) / Convert.ToDouble(buyrat.Trim))
+                    strFirstRate = ratenodes.Item(0)("StaffBuyRate").InnerText
+                    strSecondRate = ratenodes.Item(1)("StaffSellRate").InnerText
+                    staffExchangeRate = Convert.ToDouble(Convert.ToDouble(strFirstRate.Trim) / Convert.ToDouble(strSecondRate.Trim))
 
                 End If
 
@@ -2222,7 +2221,7 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim senderNodeheader As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Header", "")
             AddXMLNode(xmlDocFinalResToIntegra, senderNodeheader, "ExtendedData", "No")
             Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
-            Dim cArray As XmlNodeList
+            Dim xmlTransactionIdList As XmlNodeList
             Dim refno As String
             Dim strStatus As Char
             strErrorDesc = ""
@@ -2230,8 +2229,8 @@ Public Class clsT24XMLtransformationFENRERIX
             If strStatus = "S" Then
                 ' GetElementsByTagName searches the whole reply, so the first transactionId in
                 ' document order is taken, whatever element contains it.
-                cArray = xmlDocT24Response.GetElementsByTagName("transactionId")
-                refno = cArray.Item(0).InnerText
+                xmlTransactionIdList = xmlDocT24Response.GetElementsByTagName("transactionId")
+                refno = xmlTransactionIdList.Item(0).InnerText
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "RefNo", refno)
@@ -2270,14 +2269,14 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim senderNodeheader As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Header", "")
             AddXMLNode(xmlDocFinalResToIntegra, senderNodeheader, "ExtendedData", "No")
             Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
-            Dim cArray As XmlNodeList
+            Dim xmlTransactionIdList As XmlNodeList
             Dim refno As String
             Dim strStatus As Char
             strErrorDesc = ""
             strStatus = GetStatusT24Response(iInterface_Mode, xmlDocT24Response)
             If strStatus = "S" Then
-                cArray = xmlDocT24Response.GetElementsByTagName("transactionId")
-                refno = cArray.Item(0).InnerText
+                xmlTransactionIdList = xmlDocT24Response.GetElementsByTagName("transactionId")
+                refno = xmlTransactionIdList.Item(0).InnerText
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "RefNo", refno)
@@ -2315,14 +2314,14 @@ Public Class clsT24XMLtransformationFENRERIX
 
             Dim senderNodeheader As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Header", "")
             Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
-            Dim cArray As XmlNodeList
+            Dim xmlTransactionIdList As XmlNodeList
             Dim refno As String
             Dim strStatus As Char
             strErrorDesc = ""
             strStatus = GetStatusT24Response(iInterface_Mode, xmlDocT24Response)
             If strStatus = "S" Then
-                cArray = xmlDocT24Response.GetElementsByTagName("transactionId")
-                refno = cArray.Item(0).InnerText
+                xmlTransactionIdList = xmlDocT24Response.GetElementsByTagName("transactionId")
+                refno = xmlTransactionIdList.Item(0).InnerText
 
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
@@ -2379,12 +2378,12 @@ Public Class clsT24XMLtransformationFENRERIX
                     xmlColumnNodeList = node.GetElementsByTagName("column")
                     Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
                     SignatureFilePATH = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGNATURE.FILE"))
-                    Dim cash As String = "0"
+                    Dim strUseSignatureFileAsIs As String = "0"
                     ' The configuration value UseSignatureFileAsIs decides whether the file
                     ' reference is rewritten: only the text 0 rewrites it, and any other value
                     ' returns SIGNATURE.FILE unchanged.
-                    cash = CommonLib.clsStaticParameter.GetConfigValue("UseSignatureFileAsIs", 1)
-                    If cash = "0" Then
+                    strUseSignatureFileAsIs = CommonLib.clsStaticParameter.GetConfigValue("UseSignatureFileAsIs", 1)
+                    If strUseSignatureFileAsIs = "0" Then
                         Dim strSignatureSourcePath As String
                         Dim strImageExtn As String
                         strSignatureSourcePath = CommonLib.clsStaticParameter.GetConfigValue("SignatureSourcePath", -1).Trim()
@@ -2583,16 +2582,16 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim senderNodeheader As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Header", "")
             AddXMLNode(xmlDocFinalResToIntegra, senderNodeheader, "ExtendedData", "No")
             Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
-            Dim cArray As XmlNodeList
+            Dim xmlTransactionIdList As XmlNodeList
             Dim refno As String
             Dim strStatus As Char
             strErrorDesc = ""
             strStatus = GetStatusT24Response(iInterface_Mode, xmlDocT24Response)
             If strStatus = "S" Then
-                cArray = xmlDocT24Response.GetElementsByTagName("transactionId")
+                xmlTransactionIdList = xmlDocT24Response.GetElementsByTagName("transactionId")
                 ' A success reply with no transactionId element makes Item(0) Nothing and throws
                 ' here, which the Catch turns into the transformation error.
-                refno = cArray.Item(0).InnerText
+                refno = xmlTransactionIdList.Item(0).InnerText
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ExtLoanNo", refno)
@@ -2629,14 +2628,14 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim senderNodeheader As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Header", "")
             AddXMLNode(xmlDocFinalResToIntegra, senderNodeheader, "ExtendedData", "No")
             Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
-            Dim cArray As XmlNodeList
+            Dim xmlTransactionIdList As XmlNodeList
             Dim refno As String
             Dim strStatus As Char
             strErrorDesc = ""
             strStatus = GetStatusT24Response(iInterface_Mode, xmlDocT24Response)
             If strStatus = "S" Then
-                cArray = xmlDocT24Response.GetElementsByTagName("transactionId")
-                refno = cArray.Item(0).InnerText
+                xmlTransactionIdList = xmlDocT24Response.GetElementsByTagName("transactionId")
+                refno = xmlTransactionIdList.Item(0).InnerText
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "TransactionId", refno)
@@ -2673,14 +2672,14 @@ Public Class clsT24XMLtransformationFENRERIX
             Dim senderNodeheader As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Header", "")
             AddXMLNode(xmlDocFinalResToIntegra, senderNodeheader, "ExtendedData", "No")
             Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
-            Dim cArray As XmlNodeList
+            Dim xmlTransactionIdList As XmlNodeList
             Dim refno As String
             Dim strStatus As Char
             strErrorDesc = ""
             strStatus = GetStatusT24Response(iInterface_Mode, xmlDocT24Response)
             If strStatus = "S" Then
-                cArray = xmlDocT24Response.GetElementsByTagName("transactionId")
-                refno = cArray.Item(0).InnerText
+                xmlTransactionIdList = xmlDocT24Response.GetElementsByTagName("transactionId")
+                refno = xmlTransactionIdList.Item(0).InnerText
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "RefNo", refno)
@@ -2760,7 +2759,7 @@ Public Class clsT24XMLtransformationFENRERIX
                     Dim strMaturityDate As String
                     Dim strExposurePrtCurr As String
 
-                    Dim detailossCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "enquiryRecord")
+                    Dim xmlEnquiryRecord As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "enquiryRecord")
 
                     ' The Account Number column is returned as ExtLoanNo; labels here are
                     ' mixed-case phrases and must match the reply exactly, including parentheses
@@ -2784,24 +2783,24 @@ Public Class clsT24XMLtransformationFENRERIX
                     strExposurePrtCurr = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Exposure (Prt Curr)"))
                     Dim strExposureUsd As String = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Exposure (in USD)"))
 
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "ExtLoanNo", strExtLoanNo)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "CustID", strCustID)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "LoanGroup", strLoanGroup)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "Category", strCategory)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "OutstandingLooanAmount", strOutstandingLooanAmount)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "PrincipalAmount", strPrincipalAmount)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "PrincipalOutstand", strPrincipalOutstand)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "PastDueAmount", strPastDueAmount)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "UsableBalance", strUsableBalance)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "EMI", strEMI)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "PaymentFrequency", strPaymentFrequency)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "Tenor", strTenor)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "InterestRate", strInterestRate)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "Currency", strCurrency)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "ValueDate", strValueDate)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "MaturityDate", strMaturityDate)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "ExposurePrtCurr", strExposurePrtCurr)
-                    AddXMLNode(xmlDocFinalResToIntegra, detailossCustomer, "ExposureUsd", strExposureUsd)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "ExtLoanNo", strExtLoanNo)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "CustID", strCustID)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "LoanGroup", strLoanGroup)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "Category", strCategory)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "OutstandingLooanAmount", strOutstandingLooanAmount)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "PrincipalAmount", strPrincipalAmount)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "PrincipalOutstand", strPrincipalOutstand)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "PastDueAmount", strPastDueAmount)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "UsableBalance", strUsableBalance)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "EMI", strEMI)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "PaymentFrequency", strPaymentFrequency)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "Tenor", strTenor)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "InterestRate", strInterestRate)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "Currency", strCurrency)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "ValueDate", strValueDate)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "MaturityDate", strMaturityDate)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "ExposurePrtCurr", strExposurePrtCurr)
+                    AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "ExposureUsd", strExposureUsd)
 
                 Next
             Else
@@ -3211,17 +3210,17 @@ Public Class clsT24XMLtransformationFENRERIX
     End Function
 
     Private Function CreateBankRequestForL3Creation() As Int32
-        Dim objDlsCreateBankRequestForL3Creation As Int32 = 0
+        Dim iBankRequestId As Int32 = 0
         Try
             objDal = New NewDal
             sql = "UspCreateBankRequestL3Creation"
-            objDlsCreateBankRequestForL3Creation = System.Convert.ToInt32(objDal.ExecScalerQuiery(sql))
+            iBankRequestId = System.Convert.ToInt32(objDal.ExecScalerQuiery(sql))
         Catch ex As Exception
             clsWriteErrorLog.WriteLogFilethrd("Error - Bank XML by System for L3Createion : ", ex.StackTrace, Err.Number, ex.Message & " Source : " & ex.Source)
             Throw ex
         End Try
 
-        Return objDlsCreateBankRequestForL3Creation
+        Return iBankRequestId
     End Function
 
     ''' <summary>
