@@ -344,15 +344,15 @@ Public Class clsT24XMLtransformationFENRERIX
             ' Uses the shared field, not a parameter; for a request id of 4521 the generated value
             ' is T240010000004521.
             Dim strGeneratedRequestId As String = GenerateT24RequestId(iTxnRefNum)
-            AddXMLNode(xmlDocT24Request, xmlNodeofsmlHeader, "requestId", strGeneratedRequestId.ToString)
+            AddXMLNode(xmlDocT24Request, xmlNodeofsmlHeader, "requestId", strGeneratedRequestId)
             ' requestId and correlationId carry the same generated value, so a reply can be tied
             ' back to the stored request by either element.
-            AddXMLNode(xmlDocT24Request, xmlNodeofsmlHeader, "correlationId", strGeneratedRequestId.ToString)
+            AddXMLNode(xmlDocT24Request, xmlNodeofsmlHeader, "correlationId", strGeneratedRequestId)
 
-            Dim xmlNodeserviceRequest_temp As XmlElement = xmlDocT24Request.CreateElement("serviceRequest")
+            xmlNodeServiceRequest = xmlDocT24Request.CreateElement("serviceRequest")
             ' The securityContext element is created with encrypt set to false and receives the
             ' credential and company children below.
-            xmlNodeServiceRequest = xmlDocT24Request.DocumentElement.AppendChild(xmlNodeserviceRequest_temp)
+            xmlDocT24Request.DocumentElement.AppendChild(xmlNodeServiceRequest)
             xmlNodeSecurityContext = AddXMLNodeWithAttribute(xmlDocT24Request, xmlNodeServiceRequest, "securityContext", "encrypt", "false")
 
             ' Reads the company from /Header/CompanyCode beneath the incoming root, so every
@@ -365,9 +365,7 @@ Public Class clsT24XMLtransformationFENRERIX
             AddXMLNode(xmlDocT24Request, xmlNodeSecurityContext, "password", clsStaticParameterT24FENRERIX.passwordT24)
             AddXMLNode(xmlDocT24Request, xmlNodeSecurityContext, "companycode", strBranchCode)
 
-            ' Returns the element that was appended to the root, the same object held in
-            ' xmlNodeServiceRequest.
-            Return xmlNodeserviceRequest_temp
+            Return xmlNodeServiceRequest
         Catch ex As Exception
             Throw ex
         End Try
@@ -1037,7 +1035,7 @@ Public Class clsT24XMLtransformationFENRERIX
 
             ' svCnt counts sub-values from 1 and is converted implicitly to the attribute string.
             For Each key As String In myArrayList
-                xmlFieldTag = AddXMLNode(xmlDocT24Request, xmlnodeAcctionTag, "field", key.ToString)
+                xmlFieldTag = AddXMLNode(xmlDocT24Request, xmlnodeAcctionTag, "field", key)
                 xmlFieldTag.SetAttribute("sv", svCnt)
                 xmlFieldTag.SetAttribute("name", "FIELD.VALUE")
                 xmlFieldTag.SetAttribute("mv", "1")
@@ -1714,13 +1712,9 @@ Public Class clsT24XMLtransformationFENRERIX
             ' converter runs before its Try.
             Return xmlDocResponseForIntegra
         Catch ex As T24Connector.T24ConnectorException
-            Dim strCustomErrorMsg As String
-            strCustomErrorMsg = clsStaticParameter.ErrorRespCodeCommunicationFailed
-            Return GenerateErrorXml(iInterface_Mode, strCustomErrorMsg, ex.InnerException.Message)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeCommunicationFailed, ex.InnerException.Message)
         Catch ex As Exception
-            Dim strCustomererrormsg As String
-            strCustomererrormsg = clsStaticParameter.ErrorRespCodeCommunicationFailed
-            Return GenerateErrorXml(iInterface_Mode, strCustomererrormsg)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeCommunicationFailed)
         End Try
     End Function
 
@@ -1740,8 +1734,7 @@ Public Class clsT24XMLtransformationFENRERIX
         ' the communication-failed code rather than the transformation code.
         xmlOFSResponseNode = xmlDocT24Response.GetElementsByTagName("enquiryColumn")
         xmlCustomerNodeList = xmlDocT24Response.GetElementsByTagName("column")
-        Dim arrayListEnquiryColumn As ArrayList = New ArrayList
-        ' The ArrayList created on the line above is replaced at once by the list returned here.
+        Dim arrayListEnquiryColumn As ArrayList
         arrayListEnquiryColumn = ArrayListForenquiryColumn(xmlOFSResponseNode)
         Try
             Dim detailsCustomers As XmlElement
@@ -1799,10 +1792,10 @@ Public Class clsT24XMLtransformationFENRERIX
                 ' FindMyAttributeValue throws when a label is missing, so every label requested in
                 ' this branch must appear in a successful reply; otherwise the whole response
                 ' becomes the transformation error document.
-                strCustomerNo = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CUSTOMER.ID"))
+                strCustomerNo = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CUSTOMER.ID")
                 strBankCBSCustomerCode = ""
                 strSalutation = ""
-                strCustomerName = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "FULL NAME"))
+                strCustomerName = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "FULL NAME")
                 ' The full name is split on single spaces only to count words; surname and given
                 ' names are then cut from the original string.
                 strArrayNameWords = strCustomerName.Trim.Split(" ")
@@ -1817,19 +1810,19 @@ Public Class clsT24XMLtransformationFENRERIX
                     ' so a name in which the same space-prefixed word appears twice loses both.
                     strCustName = strCustomerName.Replace(strSurName, "")
                 End If
-                strAcShortName = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "SHORT.NAME"))
-                strCustGender = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "GENDER"))
-                strDOB = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "DOB"))
-                strPPNum = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "PASSPORT.NO"))
+                strAcShortName = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "SHORT.NAME")
+                strCustGender = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "GENDER")
+                strDOB = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "DOB")
+                strPPNum = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "PASSPORT.NO")
                 strIDNum = ""
-                strPPExpDate = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "PP.EXPIRY.DATE"))
-                strNationality = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "NATIONALITY"))
-                strAddress1 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS1"))
-                strAddress2 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS2"))
-                strAddress3 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS3"))
-                strAddress4 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS4"))
-                strAddress5 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS5"))
-                strCountry = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "COUNTRY"))
+                strPPExpDate = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "PP.EXPIRY.DATE")
+                strNationality = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "NATIONALITY")
+                strAddress1 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS1")
+                strAddress2 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS2")
+                strAddress3 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS3")
+                strAddress4 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS4")
+                strAddress5 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ADDRESS5")
+                strCountry = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "COUNTRY")
 
                 ' BranchCode, Salutation and IDNum are written as empty elements because their
                 ' values are fixed to "" above.
@@ -1857,17 +1850,17 @@ Public Class clsT24XMLtransformationFENRERIX
                 ' ExtendedData here is a child of Data, while the Header's ExtendedData child is
                 ' set to Yes to signal that this block is present.
                 Dim extendNode As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, senderNodedata, "ExtendedData")
-                strVisaNo = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "VISA.NO"))
-                strVisaExpDate = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "VISA.EXP.DATE"))
-                strMaritalStatus = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "MARITAL.STATUS"))
-                strMobileNo = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "MOBILE.NO"))
-                strEmailId = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "EMAIL.ID"))
-                strResidence = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "RESIDENCE"))
-                strInvestorType = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "INVESTOR.TYPE"))
-                strTarget = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "TARGET"))
-                strStatementMode = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "STATEMENT.MODE"))
-                strStaffNonStaff = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "STAFF.NONSTAFF"))
-                strOverseasAddr = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "OVERSEAS.ADDR"))
+                strVisaNo = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "VISA.NO")
+                strVisaExpDate = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "VISA.EXP.DATE")
+                strMaritalStatus = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "MARITAL.STATUS")
+                strMobileNo = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "MOBILE.NO")
+                strEmailId = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "EMAIL.ID")
+                strResidence = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "RESIDENCE")
+                strInvestorType = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "INVESTOR.TYPE")
+                strTarget = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "TARGET")
+                strStatementMode = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "STATEMENT.MODE")
+                strStaffNonStaff = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "STAFF.NONSTAFF")
+                strOverseasAddr = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "OVERSEAS.ADDR")
 
                 AddXMLNode(xmlDocFinalResToIntegra, extendNode, "VisaNo", strVisaNo)
                 AddXMLNode(xmlDocFinalResToIntegra, extendNode, "VisaExpDate", strVisaExpDate)
@@ -1888,9 +1881,7 @@ Public Class clsT24XMLtransformationFENRERIX
 
             Return xmlDocFinalResToIntegra
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
     End Function
 
@@ -1908,7 +1899,7 @@ Public Class clsT24XMLtransformationFENRERIX
         Dim size As Int32
         Dim xmlOFSResponseNode As XmlNodeList
         Dim xmlCustomerNodeList As XmlNodeList
-        Dim arrayListEnquiryColumn As ArrayList = New ArrayList
+        Dim arrayListEnquiryColumn As ArrayList
         Dim xmlCustomerNodeElement As XmlElement
         Dim detailsAcctDetails As XmlElement
         Dim strArrayJoint() As String
@@ -1951,7 +1942,7 @@ Public Class clsT24XMLtransformationFENRERIX
                     detailsAcctDetails = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
                     strBankPOA = ""
 
-                    strBankCBSCustomerCode = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT.NUMBER"))
+                    strBankCBSCustomerCode = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT.NUMBER")
                     strClientName = ""
                     strAcType = ""
 
@@ -1965,7 +1956,7 @@ Public Class clsT24XMLtransformationFENRERIX
                         strAcType = arrBranchCustId(1)
                     End If
 
-                    strCurrency = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CURRENCY"))
+                    strCurrency = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CURRENCY")
                     strAccountBalance = ""
                     strIsPrimary = ""
 
@@ -1988,13 +1979,13 @@ Public Class clsT24XMLtransformationFENRERIX
                     Dim strJointCust2 As String
                     Dim strJointCust3 As String
 
-                    strCustomerID = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CUSTOMER.ID"))
+                    strCustomerID = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CUSTOMER.ID")
                     ' The unsplit BANK NAME text is also returned as BankName in ExtendedData.
                     strBankName = strBankNameValue
-                    strBankBranch = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "BANK BRANCH"))
-                    strJointCust1 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER1"))
-                    strJointCust2 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER2"))
-                    strJointCust3 = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER3"))
+                    strBankBranch = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "BANK BRANCH")
+                    strJointCust1 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER1")
+                    strJointCust2 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER2")
+                    strJointCust3 = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "JOINT.CUSTOMER3")
 
 
                     AddXMLNode(xmlDocFinalResToIntegra, extendNode, "CustomerID", strCustomerID)
@@ -2016,9 +2007,7 @@ Public Class clsT24XMLtransformationFENRERIX
 
             Return xmlDocFinalResToIntegra
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
     End Function
 
@@ -2055,9 +2044,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 ratenodes = xmlDocT24Response.SelectNodes("/Reply/DataBlock/EXRATE/Data")
                 staffExchangeRate = "0"
                 Dim strTransactionType As String
-                Dim transationTypePath As String
-                transationTypePath = "/Data/TransactionType"
-                strTransactionType = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, transationTypePath)
+                strTransactionType = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/TransactionType")
                 ' For type B the rate is the first record's StaffSellRate divided by the second
                 ' record's StaffBuyRate; for type S it is the first StaffBuyRate divided by the
                 ' second StaffSellRate. Example: 120 and 100 give 1.2. The comparison uppercases
@@ -2066,12 +2053,12 @@ Public Class clsT24XMLtransformationFENRERIX
 
                     strFirstRate = ratenodes.Item(0)("StaffSellRate").InnerText
                     strSecondRate = ratenodes.Item(1)("StaffBuyRate").InnerText
-                    staffExchangeRate = Convert.ToDouble(Convert.ToDouble(strFirstRate.Trim) / Convert.ToDouble(strSecondRate.Trim))
+                    staffExchangeRate = Convert.ToDouble(strFirstRate.Trim) / Convert.ToDouble(strSecondRate.Trim)
                 ElseIf strTransactionType.ToUpper = "S" Then
 
                     strFirstRate = ratenodes.Item(0)("StaffBuyRate").InnerText
                     strSecondRate = ratenodes.Item(1)("StaffSellRate").InnerText
-                    staffExchangeRate = Convert.ToDouble(Convert.ToDouble(strFirstRate.Trim) / Convert.ToDouble(strSecondRate.Trim))
+                    staffExchangeRate = Convert.ToDouble(strFirstRate.Trim) / Convert.ToDouble(strSecondRate.Trim)
 
                 End If
 
@@ -2086,11 +2073,9 @@ Public Class clsT24XMLtransformationFENRERIX
             End If
 
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
             ' Assigning to the function name and then using Exit Function returns the error
             ' document; the final Return below is skipped.
-            T24RespToIntegraResCurrency = GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            T24RespToIntegraResCurrency = GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
             Exit Function
         End Try
         Return xmlDocFinalResToIntegra
@@ -2107,7 +2092,7 @@ Public Class clsT24XMLtransformationFENRERIX
         Dim xmlCustomerNodeList As XmlNodeList
         xmlOFSResponseNode = xmlDocT24Response.GetElementsByTagName("enquiryColumn")
         xmlCustomerNodeList = xmlDocT24Response.GetElementsByTagName("column")
-        Dim arrayListEnquiryColumn As ArrayList = New ArrayList
+        Dim arrayListEnquiryColumn As ArrayList
         arrayListEnquiryColumn = ArrayListForenquiryColumn(xmlOFSResponseNode)
         Try
             Dim detailsCustomers As XmlElement
@@ -2135,25 +2120,23 @@ Public Class clsT24XMLtransformationFENRERIX
                 Dim strCurrency As String
                 Dim strFreeBalance As String
                 Dim strAccountUsable As String
-                Dim custIDPath As String
 
 
                 ' The customer id is copied from the incoming request, not from the reply, using
                 ' the path /Data/CustId; XPath is case-sensitive, so a request carrying CustID
                 ' throws here and yields the transformation error.
-                custIDPath = "/Data/CustId"
-                strCustomerNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, custIDPath)
+                strCustomerNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/CustId")
 
                 ' Labels must match the reply exactly; this one is ACCOUNT NUMBER with a space,
                 ' while most others use dotted names.
-                strBankCBSCustomerCode = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT NUMBER"))
+                strBankCBSCustomerCode = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT NUMBER")
                 ' Currency is always returned empty by this converter.
                 strCurrency = ""
 
-                strFreeBalance = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "AVAILABLE.BALANCE"))
+                strFreeBalance = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "AVAILABLE.BALANCE")
                 ' ACCOUNT.ACTIVE feeds both AccountUsable here and AccountActive in ExtendedData,
                 ' so the two always carry the same value.
-                strAccountUsable = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT.ACTIVE"))
+                strAccountUsable = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT.ACTIVE")
 
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc.Trim)
@@ -2172,12 +2155,12 @@ Public Class clsT24XMLtransformationFENRERIX
                 Dim OdLimitRef As String
                 Dim MwiOdRef As String
 
-                AccountActive = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT.ACTIVE"))
-                Customer = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CUSTOMER"))
-                WorkingBalance = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "WORKING.BALANCE"))
-                PostingRestrict = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "POSTING.RESTRICT"))
-                OdLimitRef = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "OD.LIMIT.REF"))
-                MwiOdRef = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "MWI.OD.REF"))
+                AccountActive = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "ACCOUNT.ACTIVE")
+                Customer = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "CUSTOMER")
+                WorkingBalance = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "WORKING.BALANCE")
+                PostingRestrict = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "POSTING.RESTRICT")
+                OdLimitRef = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "OD.LIMIT.REF")
+                MwiOdRef = FindMyAttributeValue(arrayListEnquiryColumn, xmlCustomerNodeList, "MWI.OD.REF")
 
 
                 AddXMLNode(xmlDocFinalResToIntegra, extendNode, "AccountActive", AccountActive)
@@ -2193,9 +2176,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -2240,9 +2221,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
 
         End Try
 
@@ -2286,9 +2265,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
 
         End Try
 
@@ -2333,9 +2310,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -2350,7 +2325,7 @@ Public Class clsT24XMLtransformationFENRERIX
         Dim xmlNodeOFSResponse As XmlNodeList
         Dim xmlColumnNodeList As XmlNodeList
         xmlNodeOFSResponse = xmlDocT24Response.GetElementsByTagName("enquiryColumn")
-        Dim arrayListEnquiryColumn As ArrayList = New ArrayList
+        Dim arrayListEnquiryColumn As ArrayList
         arrayListEnquiryColumn = ArrayListForenquiryColumn(xmlNodeOFSResponse)
         Try
             Dim node As XmlElement
@@ -2377,7 +2352,7 @@ Public Class clsT24XMLtransformationFENRERIX
                     ' record.
                     xmlColumnNodeList = node.GetElementsByTagName("column")
                     Dim detailsCustomer As XmlElement = AddXMLNode(xmlDocFinalResToIntegra, rootNodeForStatus, "Data", "")
-                    SignatureFilePATH = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGNATURE.FILE"))
+                    SignatureFilePATH = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGNATURE.FILE")
                     Dim strUseSignatureFileAsIs As String = "0"
                     ' The configuration value UseSignatureFileAsIs decides whether the file
                     ' reference is rewritten: only the text 0 rewrites it, and any other value
@@ -2394,9 +2369,9 @@ Public Class clsT24XMLtransformationFENRERIX
                         If strSignatureSourcePath.Length > 0 Then SignatureFilePATH = strSignatureSourcePath & SignatureFilePATH
                         If strImageExtn.Length > 0 Then SignatureFilePATH = SignatureFilePATH & "." & strImageExtn
                     End If
-                    SigneeName = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGNEE.NAME"))
-                    SignType = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGN.TYPE"))
-                    SignExpDate = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGN.EXP.DATE"))
+                    SigneeName = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGNEE.NAME")
+                    SignType = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGN.TYPE")
+                    SignExpDate = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "SIGN.EXP.DATE")
                     AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                     AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
                     AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "SignatureFile", SignatureFilePATH)
@@ -2412,9 +2387,7 @@ Public Class clsT24XMLtransformationFENRERIX
             End If
 
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -2438,7 +2411,7 @@ Public Class clsT24XMLtransformationFENRERIX
         Dim xmlColumnNodeList As XmlNodeList
         xmlOFSResponseNode = xmlDocT24Response.GetElementsByTagName("enquiryColumn")
         xmlColumnNodeList = xmlDocT24Response.GetElementsByTagName("column")
-        Dim arrayListEnquiryColumn As ArrayList = New ArrayList
+        Dim arrayListEnquiryColumn As ArrayList
         arrayListEnquiryColumn = ArrayListForenquiryColumn(xmlOFSResponseNode)
         Try
             Dim node As XmlElement
@@ -2462,12 +2435,12 @@ Public Class clsT24XMLtransformationFENRERIX
             strErrorDesc = ""
             responseStatus = GetStatusT24Response(iInterface_Mode, xmlDocT24Response)
             If responseStatus = "S" Then
-                strT24LoanNo = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "T24 loan Ref"))
-                strMwiLoanNo = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "MWI REF NO"))
-                strPrinOS = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "OS PRIN BALANCE"))
-                strIntOs = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "OS INT BALANCE"))
-                strMaturityStatus = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "MATURITY STATUS"))
-                strMaturityDate = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "MATURITY DATE"))
+                strT24LoanNo = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "T24 loan Ref")
+                strMwiLoanNo = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "MWI REF NO")
+                strPrinOS = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "OS PRIN BALANCE")
+                strIntOs = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "OS INT BALANCE")
+                strMaturityStatus = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "MATURITY STATUS")
+                strMaturityDate = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "MATURITY DATE")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "Status", "S")
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "T24LoanNo", strT24LoanNo)
@@ -2482,9 +2455,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -2601,9 +2572,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -2645,9 +2614,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -2689,9 +2656,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -2709,7 +2674,7 @@ Public Class clsT24XMLtransformationFENRERIX
         ' Labels are collected before the Try, so a malformed enquiryColumn is reported by the
         ' dispatcher with the communication-failed code.
         xmlNodeOFSResponse = xmlDocT24Response.GetElementsByTagName("enquiryColumn")
-        Dim arrayListEnquiryColumn As ArrayList = New ArrayList
+        Dim arrayListEnquiryColumn As ArrayList
         arrayListEnquiryColumn = ArrayListForenquiryColumn(xmlNodeOFSResponse)
         Dim responseStatus As Char
         Try
@@ -2764,24 +2729,24 @@ Public Class clsT24XMLtransformationFENRERIX
                     ' The Account Number column is returned as ExtLoanNo; labels here are
                     ' mixed-case phrases and must match the reply exactly, including parentheses
                     ' in the two exposure labels.
-                    strExtLoanNo = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Account Number"))
-                    strCustID = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Customer Number"))
-                    strLoanGroup = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Loan Group"))
-                    strCategory = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Category"))
-                    strOutstandingLooanAmount = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "OutStanding Loan Amt"))
-                    strPrincipalAmount = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Principal Amount"))
-                    strPrincipalOutstand = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Principal Outstand"))
-                    strPastDueAmount = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Past Due Amount"))
-                    strUsableBalance = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Usable Balance"))
-                    strEMI = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "EMI"))
-                    strPaymentFrequency = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Payment Frequency"))
-                    strTenor = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Tenor"))
-                    strInterestRate = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Interest Rate"))
-                    strCurrency = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Currency"))
-                    strValueDate = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Value Date"))
-                    strMaturityDate = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Maturity Date"))
-                    strExposurePrtCurr = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Exposure (Prt Curr)"))
-                    Dim strExposureUsd As String = System.Convert.ToString(FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Exposure (in USD)"))
+                    strExtLoanNo = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Account Number")
+                    strCustID = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Customer Number")
+                    strLoanGroup = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Loan Group")
+                    strCategory = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Category")
+                    strOutstandingLooanAmount = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "OutStanding Loan Amt")
+                    strPrincipalAmount = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Principal Amount")
+                    strPrincipalOutstand = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Principal Outstand")
+                    strPastDueAmount = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Past Due Amount")
+                    strUsableBalance = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Usable Balance")
+                    strEMI = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "EMI")
+                    strPaymentFrequency = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Payment Frequency")
+                    strTenor = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Tenor")
+                    strInterestRate = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Interest Rate")
+                    strCurrency = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Currency")
+                    strValueDate = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Value Date")
+                    strMaturityDate = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Maturity Date")
+                    strExposurePrtCurr = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Exposure (Prt Curr)")
+                    Dim strExposureUsd As String = FindMyAttributeValue(arrayListEnquiryColumn, xmlColumnNodeList, "Exposure (in USD)")
 
                     AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "ExtLoanNo", strExtLoanNo)
                     AddXMLNode(xmlDocFinalResToIntegra, xmlEnquiryRecord, "CustID", strCustID)
@@ -2810,9 +2775,7 @@ Public Class clsT24XMLtransformationFENRERIX
                 AddXMLNode(xmlDocFinalResToIntegra, detailsCustomer, "ErrorDesc", strErrorDesc)
             End If
         Catch ex As Exception
-            Dim ErrorRespCode As String
-            ErrorRespCode = clsStaticParameter.ErrorRespCodeXMLTransformation
-            Return GenerateErrorXml(iInterface_Mode, ErrorRespCode)
+            Return GenerateErrorXml(iInterface_Mode, clsStaticParameter.ErrorRespCodeXMLTransformation)
         End Try
         Return xmlDocFinalResToIntegra
     End Function
@@ -3087,8 +3050,7 @@ Public Class clsT24XMLtransformationFENRERIX
         ' The interface names here differ in places from the enum member names (mode 0 is
         ' GetCustomerDetails, mode 6 is SetBalanceTransfer), so callers expecting a particular
         ' root must follow this table, not the enum.
-        Dim strRootElementName As String = "INT_Response_" & strInterFaceName
-        Return strRootElementName
+        Return "INT_Response_" & strInterFaceName
     End Function
 
     ''' <summary>
@@ -3254,10 +3216,8 @@ Public Class clsT24XMLtransformationFENRERIX
 
     Private Function FindMyObjectIndex(ByVal myList As ArrayList, ByVal strIdValue As String) As Int32
         Dim idxVal As Int32
-        Dim objVal As Object
 
-        objVal = strIdValue
-        idxVal = myList.IndexOf(objVal)
+        idxVal = myList.IndexOf(strIdValue)
 
         If idxVal < 0 Then
             Return -1
@@ -3275,7 +3235,6 @@ Public Class clsT24XMLtransformationFENRERIX
 
         Dim strVal As String
         Dim idxVal As Int32
-        Dim objVal As Object
 
         ' The exception is created up front with the requested label in its message, so the log
         ' shows which column was missing.
@@ -3286,15 +3245,14 @@ Public Class clsT24XMLtransformationFENRERIX
             ' records, the index selects from whatever column list the caller passed, so callers
             ' pass per-record lists when records repeat.
             If myArList.Count > 0 And xnListFrom.Count >= myArList.Count Then
-                objVal = strIdValue
-                idxVal = myArList.IndexOf(objVal)
+                idxVal = myArList.IndexOf(strIdValue)
                 If idxVal < 0 Then
                     strVal = Nothing
                     Throw ex
                 End If
                 ' InnerXml is returned, so a column holding child markup or escaped characters
                 ' comes back in serialized form rather than as plain text.
-                strVal = System.Convert.ToString(xnListFrom.Item(idxVal).InnerXml)
+                strVal = xnListFrom.Item(idxVal).InnerXml
             Else
                 strVal = Nothing
                 Throw ex
