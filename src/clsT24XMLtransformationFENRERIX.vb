@@ -47,9 +47,7 @@ Public Class clsT24XMLtransformationFENRERIX
 
     ''' <summary>
     ''' Values are the interface modes callers pass as iInterface_Mode. The numbers are not
-    ''' contiguous (7 to 10 are absent), and the same integers are matched as literals in
-    ''' CreateRootElementForIntegraResponse, GetStatusT24Response and GetErrorDescT24Response, so
-    ''' renumbering a member would silently break those Select Case blocks.
+    ''' contiguous (7 to 10 are absent), and callers and stored requests use them as they stand.
     ''' </summary>
     Public Enum Interface_Name
         ''' <summary>
@@ -2972,79 +2970,79 @@ Public Class clsT24XMLtransformationFENRERIX
     Private Function CreateRootElementForIntegraResponse(ByVal xmlDocT24RespToIntegraRes As XmlDocument, ByVal iInterface_Mode As Integer) As String
         Dim strInterFaceName As String = ""
         Select Case iInterface_Mode
-            Case 0 ' Interface Call for Customer Detauls
+            Case Interface_Name.L3Creatation ' Interface Call for Customer Detauls
                 strInterFaceName = "GetCustomerDetails"
-            Case 1 ' Interface Call for Bank Account Detauls
+            Case Interface_Name.BankCreation ' Interface Call for Bank Account Detauls
                 strInterFaceName = "GetBankDetails"
-            Case 2 ' Interface Call for Currency Rate
+            Case Interface_Name.Currency ' Interface Call for Currency Rate
                 strInterFaceName = "GetCurrencyRate"
-            Case 3 ' Interface Call for Account Balance
+            Case Interface_Name.AccountBalance ' Interface Call for Account Balance
                 strInterFaceName = "GetAccountBalance"
-            Case 4 ' Interface Call for Set Hold Amount
+            Case Interface_Name.AccountHold ' Interface Call for Set Hold Amount
                 strInterFaceName = "SetAccountHold"
-            Case 5 ' Interface Call for Account UnHold
+            Case Interface_Name.AccountUnHold ' Interface Call for Account UnHold
                 strInterFaceName = "SetAccountUnHold"
-            Case 6 ' Interface Call for Account BalanceTransfer / AutoAuthorization Entry 
+            Case Interface_Name.AccountBalanceTransfer ' Interface Call for Account BalanceTransfer / AutoAuthorization Entry 
                 strInterFaceName = "SetBalanceTransfer"
-            Case 11
+            Case Interface_Name.SignatureDetails
                 strInterFaceName = "SignatureDetails"
-            Case 12
+            Case Interface_Name.LoanCreationInT24
                 strInterFaceName = "LoanCreationInT24"
-            Case 13
+            Case Interface_Name.LoanEnquiry
                 strInterFaceName = "LoanEnquiry"
-            Case 14
+            Case Interface_Name.LoanPrincipalIncrease
                 strInterFaceName = "LoanPrincipalIncrease"
-            Case 15
+            Case Interface_Name.LoanPrepayment
                 strInterFaceName = "LoanPrepayment"
-            Case 16
+            Case Interface_Name.LoanMaintenance
                 strInterFaceName = "LoanMaintenance"
-            Case 17
+            Case Interface_Name.ParentODCreation
                 strInterFaceName = "ParentODCreation"
-            Case 18
+            Case Interface_Name.ChildODlimitCreation
                 strInterFaceName = "ChildODlimitCreation"
-            Case 19
+            Case Interface_Name.LinkODtoAccount
                 strInterFaceName = "LinkODtoAccount"
-            Case 20
+            Case Interface_Name.LinkODLimittoBank
                 strInterFaceName = "LinkODLimittoBank"
-            Case 21
+            Case Interface_Name.Routine
                 strInterFaceName = "Routine"
-            Case 22
+            Case Interface_Name.SecurityHoldingsUpdateOnline
                 strInterFaceName = "SecurityHoldingsUpdateOnline"
-            Case 23
+            Case Interface_Name.SecurityHoldingsUpdateReval
                 strInterFaceName = "SecurityHoldingsUpdateReval"
-            Case 24
+            Case Interface_Name.AuthorizeTheDebitEntry
                 strInterFaceName = "AuthorizeTheDebitEntry"
-            Case 25
+            Case Interface_Name.UnauthorizedDebitEntry
                 strInterFaceName = "UnauthorizedDebitEntry"
-            Case 26
+            Case Interface_Name.AccountHoldModify
                 strInterFaceName = "AccountHoldModify"
-            Case 27
+            Case Interface_Name.LoanCreationInT24Reverse
                 strInterFaceName = "LoanCreationInT24Reverse"
-            Case 28
+            Case Interface_Name.AccountBalanceTransferReverse
                 strInterFaceName = "AccountBalanceTransferReverse"
-            Case 29
+            Case Interface_Name.AuthorizeTheDebitEntryReverse
                 strInterFaceName = "AuthorizeTheDebitEntryReverse"
-            Case 30
+            Case Interface_Name.LoanPrincipalIncreaseReverse
                 strInterFaceName = "LoanPrincipalIncreaseReverse"
-            Case 31
+            Case Interface_Name.LoanPrepaymentReverse
                 strInterFaceName = "LoanPrepaymentReverse"
-            Case 32
+            Case Interface_Name.LoanMaintenanceReverse
                 strInterFaceName = "LoanMaintenanceReverse"
-            Case 33
+            Case Interface_Name.SecurityHoldingsUpdateOnlineReverse
                 strInterFaceName = "SecurityHoldingsUpdateOnlineReverse"
-            Case 34
+            Case Interface_Name.SecurityHoldingsUpdateRevalReverse
                 strInterFaceName = "SecurityHoldingsUpdateRevalReverse"
-            Case 35
+            Case Interface_Name.ParentODCreationReverse
                 strInterFaceName = "ParentODCreationReverse"
-            Case 36
+            Case Interface_Name.ChildODlimitCreationReverse
                 strInterFaceName = "ChildODlimitCreationReverse"
-            Case 37
+            Case Interface_Name.LinkODtoAccountReverse
                 strInterFaceName = "LinkODtoAccountReverse"
-            Case 38
+            Case Interface_Name.LinkODLimittoBankReverse
                 strInterFaceName = "LinkODLimittoBankReverse"
-            Case 39
+            Case Interface_Name.UnauthorizedDebitEntryDelete
                 strInterFaceName = "UnauthorizedDebitEntryDelete"
-            Case 40
+            Case Interface_Name.ClientTotalExposure
                 strInterFaceName = "ClientTotalExposure"
         End Select
         ' The interface names here differ in places from the enum member names (mode 0 is
@@ -3087,7 +3085,7 @@ Public Class clsT24XMLtransformationFENRERIX
 
         ' The override ignores the fault-element check: for these four modes a reply with a fault
         ' element but status OK counts as S.
-        If iInterface_Mode = 0 Or iInterface_Mode = 1 Or iInterface_Mode = 11 Or iInterface_Mode = 13 Then
+        If iInterface_Mode = Interface_Name.L3Creatation Or iInterface_Mode = Interface_Name.BankCreation Or iInterface_Mode = Interface_Name.SignatureDetails Or iInterface_Mode = Interface_Name.LoanEnquiry Then
             Dim xmlNodeListforGetCustomer As XmlNodeList
             Dim xmlAttributeOfStatus As XmlAttribute
             xmlNodeListforGetCustomer = xmlDocT24Response.GetElementsByTagName("ofsStandardEnquiry")
@@ -3142,7 +3140,7 @@ Public Class clsT24XMLtransformationFENRERIX
         Else
             ' These texts describe why an enquiry counted as failed, matching the cases
             ' GetStatusT24Response checks; an OK status yields an empty description.
-            If iInterface_Mode = 0 Or iInterface_Mode = 1 Or iInterface_Mode = 11 Or iInterface_Mode = 13 Then
+            If iInterface_Mode = Interface_Name.L3Creatation Or iInterface_Mode = Interface_Name.BankCreation Or iInterface_Mode = Interface_Name.SignatureDetails Or iInterface_Mode = Interface_Name.LoanEnquiry Then
                 Dim xmlNodeListforGetCustomer As XmlNodeList
                 Dim xmlAttributeOfStatus As XmlAttribute
                 xmlNodeListforGetCustomer = xmlDocT24Response.GetElementsByTagName("ofsStandardEnquiry")
